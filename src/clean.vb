@@ -31,11 +31,11 @@ Module Clean
                 Else : changed = True
                 End If
             End While
+            ' Close the reader on both paths; it still holds the file that may be recreated next.
+            infile.Close()
 
             ' The file is rewritten only when at least one line was dropped.
             If changed Then
-                ' Close the reader first, because it still holds the file that is recreated next.
-                infile.Close()
                 outfile = System.IO.File.CreateText(helpfile)
                 outfile.Write(newContents)
                 outfile.Flush()

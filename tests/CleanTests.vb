@@ -34,6 +34,8 @@ Public Class CleanTests
         Dim said = Run("Keep 1" & vbLf & "Peg 2", file)
         Assert.Equal("Keep 1" & vbLf & "Peg 2", System.IO.File.ReadAllText(file))
         Assert.Contains("File OK", said)
+        ' Opens unshared only once the program has let go of the file.
+        System.IO.File.Open(file, FileMode.Open, FileAccess.ReadWrite, FileShare.None).Close()
     End Sub
 
     <Fact>
