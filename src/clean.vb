@@ -1,7 +1,7 @@
 Module Clean
 
     Sub Main()
-        Dim am3reghelp As String, REG_PATH As String, objRegKey As Microsoft.Win32.RegistryKey
+        Dim helpPath As String, REG_PATH As String, objRegKey As Microsoft.Win32.RegistryKey
         Dim helpfile As String
         Const HELP_KEY As String = "HelpPath"
         Dim newContents As String, infile As System.IO.StreamReader, changed As Boolean = False
@@ -12,12 +12,12 @@ Module Clean
         objRegKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey(REG_PATH, False)
         If Not objRegKey Is Nothing Then
             Console.WriteLine("ArcView 3.x registry key found...")
-            am3reghelp = objRegKey.GetValue(HELP_KEY, 0)
+            helpPath = objRegKey.GetValue(HELP_KEY, 0)
             objRegKey.Close()
         End If
-        Console.WriteLine("ArcView help directory found at: " & am3reghelp & "...")
+        Console.WriteLine("ArcView help directory found at: " & helpPath & "...")
 
-        helpfile = am3reghelp & "\arcview.cnt"
+        helpfile = helpPath & "\arcview.cnt"
         If System.IO.File.Exists(helpfile) Then
             infile = System.IO.File.OpenText(helpfile)
             While infile.Peek <> -1
