@@ -21,13 +21,13 @@ Module Clean
         If System.IO.File.Exists(helpfile) Then
             infile = System.IO.File.OpenText(helpfile)
             While infile.Peek <> -1
-                Dim x As String
-                x = infile.ReadLine
+                Dim line As String
+                line = infile.ReadLine
                 ' Case-insensitive: any line containing "pegger" anywhere is dropped.
-                If InStr(x, "pegger", CompareMethod.Text) = 0 Then
+                If InStr(line, "pegger", CompareMethod.Text) = 0 Then
                     ' Kept lines are rejoined with CRLF, so the output always ends with a line
                     ' break.
-                    newContents = newContents & x & vbCrLf
+                    newContents = newContents & line & vbCrLf
                 Else : changed = True
                 End If
             End While
